@@ -540,8 +540,17 @@ Public Class Form1
     Private Sub DataGridView1_CellContentDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellContentDoubleClick
 
         ' Opens the row's IP address as an http page in the default browser.
-        Process.Start("http://" & DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString())
+        openWebPage("http://" & DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString())
 
+    End Sub
+
+    'open the url in the default browser; on Unix through xdg-open, since Process.Start(url) fails there
+    Private Sub openWebPage(ByVal url As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", url)
+        Else
+            Process.Start(url)
+        End If
     End Sub
 
     Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
@@ -628,7 +637,7 @@ Public Class Form1
     Private Sub DeviceSettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeviceSettingsToolStripMenuItem.Click
 
         ' Same as double-clicking a row: opens the device page at the row's IP.
-        Process.Start("http://" & DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString())
+        openWebPage("http://" & DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString())
 
     End Sub
 
