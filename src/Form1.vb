@@ -207,7 +207,7 @@ Public Class Form1
                     udpServer.Client.Bind(ipe)
                     udpServer.Client.ReceiveBufferSize = 4096
                     udpServer.Client.ReceiveTimeout = 100
-                    ipSerachServer()
+                    ipSerachServer(udpServer)
                     udpSendData("255.255.255.255", IPSearchCommand)
                     Console.WriteLine(ipInfo.Address.ToString())
 
@@ -244,6 +244,7 @@ Public Class Form1
         Catch ex As Exception
             Console.WriteLine(ex.ToString())
             Console.WriteLine()
+            udpClient.Close()
         End Try
         ' Always returns Nothing.
         Return Nothing
@@ -259,7 +260,7 @@ Public Class Form1
             DataGridView1.Rows.Clear()
             ThreadSend = New Thread(AddressOf udpSendDataThread)
             ThreadSend.Start()
-        ElseIf (Not ThreadSend.IsAlive) And Not ThreadReceive.IsAlive Then
+        ElseIf (Not ThreadSend.IsAlive) AndAlso (ThreadReceive Is Nothing OrElse Not ThreadReceive.IsAlive) Then
             DataGridView1.Rows.Clear()
             ThreadSend = New Thread(AddressOf udpSendDataThread)
             ThreadSend.Start()
@@ -268,9 +269,10 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Waits for one reply on udpServer, decodes it into a grid row, then starts the next wait.
+    ''' Waits for one reply on the given listener, decodes it into a grid row, then starts the next wait
+    ''' on the same listener.
     ''' </summary>
-    Public Sub waitForReceive()
+    Public Sub waitForReceive(ByVal listener As UdpClient)
 
         Try
 
@@ -280,10 +282,10 @@ Public Class Form1
             Dim NewDeviceFlag As Boolean
             Dim outputData(6) As String
 
-            ' Receive blocks for at most the 100 ms set on udpServer. The sender address it writes
+            ' Receive blocks for at most the 100 ms set on the listener. The sender address it writes
             ' back goes into a temporary endpoint and is discarded. A reply shorter than 20 bytes
             ' makes an Array.Copy below throw, which lands in the Catch.
-            receiveData = udpServer.Receive(New IPEndPoint(IPAddress.Broadcast, ourPort))
+            receiveData = listener.Receive(New IPEndPoint(IPAddress.Broadcast, ourPort))
 
             ' Convert binary data to string and strip extract
             Dim stringData As String = Encoding.UTF8.GetString(receiveData)
@@ -419,14 +421,14 @@ Public Class Form1
 
                 ' Each accepted reply starts a new receive thread for the next one. The chain ends
                 ' when Receive gets no datagram within the 100 ms ReceiveTimeout, throws, and the
-                ' Catch closes udpServer.
-                ipSerachServer()
+                ' Catch closes this listener.
+                ipSerachServer(listener)
             End If
 
         Catch e As Exception
             Console.WriteLine(e.ToString())
             Console.WriteLine()
-            udpServer.Close()
+            listener.Close()
             Exit Sub
 
 
@@ -524,9 +526,10 @@ Public Class Form1
 
 
     'Ethernet IP serach server start up
-    Public Sub ipSerachServer()
-        ' A new receive thread is created on each call. ThreadReceive holds only the latest one.
-        ThreadReceive = New Thread(AddressOf waitForReceive)
+    Public Sub ipSerachServer(ByVal listener As UdpClient)
+        ' A new receive thread is created on each call, for the given listener. ThreadReceive holds
+        ' only the latest one.
+        ThreadReceive = New Thread(Sub() waitForReceive(listener))
         ThreadReceive.Start()
 
     End Sub
@@ -540,6 +543,7 @@ Public Class Form1
     Private Sub DataGridView1_CellContentDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellContentDoubleClick
 
         ' Opens the row's IP address as an http page in the default browser.
+        If DataGridView1.CurrentRow Is Nothing OrElse DataGridView1.CurrentRow.IsNewRow Then Exit Sub
         openWebPage("http://" & DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString())
 
     End Sub
@@ -562,7 +566,8 @@ Public Class Form1
 
 
         Dim form2 As New Form2
-        ' Reads the IP and mask from the current row, which must exist.
+        ' Reads the IP and mask from the current row; a row with no device has nothing to change.
+        If DataGridView1.CurrentRow Is Nothing OrElse DataGridView1.CurrentRow.IsNewRow Then Exit Sub
         ipForForm2 = DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString()
         subnetForForm2 = DataGridView1.Item(2, DataGridView1.CurrentRow.Index).Value.ToString()
 
@@ -574,7 +579,10 @@ Public Class Form1
                 ipForForm2 = form2.TextBox1.Text
                 subnetForForm2 = form2.TextBox2.Text
 
-                If ipForForm2 <> "" And subnetForForm2 <> "" Then
+                ' Each field must be four dot-separated numbers 0-255, as the command carries them.
+                ' Anything else, an empty field too, sends nothing.
+                If {ipForForm2, subnetForForm2}.All(Function(text) text.Split(".").Length = 4 AndAlso
+                                                    text.Split(".").All(Function(part) Byte.TryParse(part, New Byte))) Then
 
                     Dim tempArray2() As String
                     ' The change is sent as two broadcasts. The first has byte 3 = 58 and carries
@@ -594,8 +602,7 @@ Public Class Form1
 
 
                     Dim tempArray As String()
-                    ' The text must have at least four dot-separated parts, each 0-255. Otherwise
-                    ' the conversion or the indexing throws, and nothing here catches it.
+                    ' The text has four dot-separated parts, each 0-255, as checked above.
                     tempArray = ipForForm2.Split(".")
                     IPSettingCommand(4) = Convert.ToInt32(tempArray(0))
                     IPSettingCommand(5) = Convert.ToInt32(tempArray(1))
@@ -637,6 +644,7 @@ Public Class Form1
     Private Sub DeviceSettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeviceSettingsToolStripMenuItem.Click
 
         ' Same as double-clicking a row: opens the device page at the row's IP.
+        If DataGridView1.CurrentRow Is Nothing OrElse DataGridView1.CurrentRow.IsNewRow Then Exit Sub
         openWebPage("http://" & DataGridView1.Item(1, DataGridView1.CurrentRow.Index).Value.ToString())
 
     End Sub

@@ -35,7 +35,7 @@ ip netns exec $dev mono "$here/bin/Debug/net48/DeviceStandIn.exe" \
     9,198.51.100.3,255.255.255.0,0A-BC-DE-F0-12-34 &
 
 if [ -z "${DISPLAY:-}" ]; then
-    coproc XVFB { ip netns exec $app Xvfb -displayfd 1 -nolisten tcp 2>/dev/null; }
+    coproc XVFB { ip netns exec $app Xvfb -displayfd 1 -nolisten tcp -noreset 2>/dev/null; }
     read -r n <&"${XVFB[0]}"
     export DISPLAY=:$n
 fi

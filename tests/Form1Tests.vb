@@ -34,6 +34,13 @@ Public Class Form1Tests
                 Select String.Join("|", row.Cells(0).Value, row.Cells(1).Value, row.Cells(2).Value, row.Cells(3).Value)).ToArray()
     End Function
 
+    ' Runs ip(8) in the tests' namespace; the tests run as root.
+    Private Shared Sub Ip(ByVal arguments As String)
+        Using command As Process = Process.Start("ip", arguments)
+            command.WaitForExit()
+        End Using
+    End Sub
+
     ' Shows a Form1 and waits for the scan it starts by itself.
     Private Shared Function StartForm() As Form1
         Dim form As New Form1
@@ -82,6 +89,41 @@ Public Class Form1Tests
             WaitForScan(form, 5)
             Assert.Equal(2, Rows(form).Length)
         End Using
+
+        ' A second adapter, listed after the devices' one and with no devices on it: each adapter
+        ' keeps its own listener, so both devices are heard at the start and after Refresh.
+        Ip("link add vb index 99999 type veth peer name vc")
+        Try
+            Ip("addr add 198.51.101.1/24 dev vb")
+            Ip("link set vb up")
+            Ip("link set vc up")
+            Using form As New Form1
+                form.Show()
+                Assert.True(WaitFor(Function() Rows(form).Length = 2, 5), "a device was not heard at the start")
+                WaitForScan(form, 5)
+                form.EthernetRefreashToolStripMenuItem.PerformClick()
+                Assert.Empty(Rows(form))
+                Assert.True(WaitFor(Function() Rows(form).Length = 2, 5), "a device was not heard after Refresh")
+            End Using
+        Finally
+            Ip("link del vb")
+        End Try
+
+        ' No adapter with an IPv4 address, so no listener starts: Refresh still scans again.
+        Dim nic As String = (From adapter In Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
+                             Where adapter.Name.StartsWith("va") Select adapter.Name).First()
+        Ip("addr del 198.51.100.1/24 dev " & nic)
+        Try
+            Using form As New Form1
+                form.Show()
+                Assert.True(WaitFor(Function() Not form.ThreadSend.IsAlive, 5), "the scan did not end")
+                Dim thread As Threading.Thread = form.ThreadSend
+                form.EthernetRefreashToolStripMenuItem.PerformClick()
+                Assert.NotSame(thread, form.ThreadSend)
+            End Using
+        Finally
+            Ip("addr add 198.51.100.1/24 dev " & nic)
+        End Try
     End Sub
 
     <Fact>
@@ -100,11 +142,16 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub IPChangeSendsNothingWithAnEmptyFieldOrOnCancel()
+    Public Sub IPChangeSendsNothingWithAnEmptyOrShortFieldOrOnCancel()
         Using form As Form1 = StartForm()
             Dim thread As Threading.Thread = form.ThreadSend
             ChangeIP(form, 0, "", "255.255.0.0", True)
+            ChangeIP(form, 0, "198.51.100.77", "255.255.0", True)
             ChangeIP(form, 0, "198.51.100.77", "255.255.0.0", False)
+            ' The empty line below the devices holds none: no dialog opens.
+            form.DataGridView1.CurrentCell = form.DataGridView1.Rows(2).Cells(0)
+            form.IPAddressToolStripMenuItem.PerformClick()
+            Assert.Empty(Application.OpenForms.OfType(Of Form2)())
             Assert.Equal(2, Rows(form).Length)
             Assert.Same(thread, form.ThreadSend)
         End Using
@@ -121,6 +168,9 @@ Public Class Form1Tests
         Environment.SetEnvironmentVariable("BROWSER", browser)
 
         Using form As Form1 = StartForm()
+            ' The empty line below the devices holds none: it opens nothing.
+            form.DataGridView1.CurrentCell = form.DataGridView1.Rows(2).Cells(0)
+            form.DeviceSettingsToolStripMenuItem.PerformClick()
             form.DataGridView1.CurrentCell = form.DataGridView1.Rows(1).Cells(0)
             form.DeviceSettingsToolStripMenuItem.PerformClick()
             Assert.True(WaitFor(Function() File.Exists(url) AndAlso File.ReadAllText(url) = "http://198.51.100.3" & vbLf, 10), "the browser was not asked")
