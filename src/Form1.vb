@@ -289,7 +289,7 @@ Public Class Form1
 
             ' Convert binary data to string and strip extract
             Dim stringData As String = Encoding.UTF8.GetString(receiveData)
-            Console.WriteLine(stringData.ToString())
+            Console.WriteLine(stringData)
 
             Console.WriteLine("Receiving ok")
 
@@ -469,9 +469,8 @@ Public Class Form1
                 outputData(2) = inputData_2
                 outputData(3) = inputData_3
 
-                Dim row() As String = outputData
                 ' Add data from th array to a new row of the table.
-                DataGridView1.Rows.Add(row)
+                DataGridView1.Rows.Add(outputData)
 
             End If
 
