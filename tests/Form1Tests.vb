@@ -5,7 +5,7 @@ Imports IPScanner
 Imports Xunit
 
 ''' <summary>
-''' One test a job, through Form1 as the program shows it. They run inside the program's network
+''' Tests of Form1 as the program shows it. They run inside the program's network
 ''' namespace made by stubs/netns.sh, where the device stand-in plays devices 7 at 198.51.100.2
 ''' and 9 at 198.51.100.3 (heard twice), and on its Xvfb screen.
 ''' </summary>
